@@ -137,7 +137,7 @@ Public Class netCasino
                                             "',[njugadors]=" & reglaJogada.ToString & ",[jugapl1]=" & reglaJoga4.ToString & _
                                             ",[jugapl2]=" & reglaJoga7.ToString & ",[jugapl3]=" & reglaJoga10.ToString & _
                                             ",[jugapl4]=" & reglaJoga13.ToString & _
-                                            "WHERE [id]=" & row("id").ToString)
+                                            " WHERE [id]=" & row("id").ToString)
 
                 Next
                 'Sinó, Canvi d'estat de les partides "Jugant-se" a "Executant-se"
@@ -242,16 +242,16 @@ Public Class netCasino
                                         ' seats lift n above njugadors and release the game
                                         ' without waiting for those players.
                                         reglaNcartes = reglaNcartes + 1
-                                        If reglaJugadors = 4 Then
+                                        If reglaJugadors = 8 Then
                                             baseDeDades.sql_insert("UPDATE [partides] SET [jugapl1]=0 WHERE [id]=" & row(0).ToString)
                                             registre.Text = registre.Text & "Jugador 1 amb temps d'aposta excedit." & vbCrLf & vbCrLf
-                                        ElseIf reglaJugadors = 7 Then
+                                        ElseIf reglaJugadors = 14 Then
                                             baseDeDades.sql_insert("UPDATE [partides] SET [jugapl2]=0 WHERE [id]=" & row(0).ToString)
                                             registre.Text = registre.Text & "Jugador 2 amb temps d'aposta excedit." & vbCrLf & vbCrLf
-                                        ElseIf reglaJugadors = 10 Then
+                                        ElseIf reglaJugadors = 20 Then
                                             baseDeDades.sql_insert("UPDATE [partides] SET [jugapl3]=0 WHERE [id]=" & row(0).ToString)
                                             registre.Text = registre.Text & "Jugador 3 amb temps d'aposta excedit." & vbCrLf & vbCrLf
-                                        ElseIf reglaJugadors = 13 Then
+                                        ElseIf reglaJugadors = 26 Then
                                             baseDeDades.sql_insert("UPDATE [partides] SET [jugapl4]=0 WHERE [id]=" & row(0).ToString)
                                             registre.Text = registre.Text & "Jugador 4 amb temps d'aposta excedit." & vbCrLf & vbCrLf
                                         End If

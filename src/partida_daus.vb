@@ -77,12 +77,12 @@ Public Class partida_daus
                     saldo = saldo - quantitatApostada
                 End If
             ElseIf resultRow("tipusApostapl2").ToString = "2" Then
-                If (dau1 + dau2) Mod 2 = 0 And Convert.ToInt32(resultRow("valorApostapl2").ToString) = 1 Then
+                If (dau1 + dau2) Mod 2 = 0 And Convert.ToInt32(resultRow("valorApostapl2").ToString) = 13 Then
                     missatge = missatge + "El jugador 2 ha encertat que la suma dels daus es parell." & Chr(13) & Chr(10)
                     saldo = Convert.ToInt32(resultRow("saldopl2").ToString)
                     quantitatApostada = Convert.ToInt32(resultRow("quantApostapl2").ToString)
                     saldo = saldo + quantitatApostada
-                ElseIf ((dau1 + dau2) Mod 2) <> 0 And Convert.ToInt32(resultRow("valorApostapl2").ToString) = 2 Then
+                ElseIf ((dau1 + dau2) Mod 2) <> 0 And Convert.ToInt32(resultRow("valorApostapl2").ToString) = 14 Then
                     missatge = missatge + "El jugador 2 ha encertat que la suma dels daus es senar." & Chr(13) & Chr(10)
                     saldo = Convert.ToInt32(resultRow("saldopl2").ToString)
                     quantitatApostada = Convert.ToInt32(resultRow("quantApostapl2").ToString)
@@ -113,12 +113,12 @@ Public Class partida_daus
                     saldo = saldo - quantitatApostada
                 End If
             ElseIf resultRow("tipusApostapl3").ToString = "2" Then
-                If (dau1 + dau2) Mod 2 = 0 And Convert.ToInt32(resultRow("valorApostapl3").ToString) = 1 Then
+                If (dau1 + dau2) Mod 2 = 0 And Convert.ToInt32(resultRow("valorApostapl3").ToString) = 13 Then
                     missatge = missatge + "El jugador 3 ha encertat que la suma dels daus es parell." & Chr(13) & Chr(10)
                     saldo = Convert.ToInt32(resultRow("saldopl3").ToString)
                     quantitatApostada = Convert.ToInt32(resultRow("quantApostapl3").ToString)
                     saldo = saldo + quantitatApostada
-                ElseIf ((dau1 + dau2) Mod 2) <> 0 And Convert.ToInt32(resultRow("valorApostapl3").ToString) = 2 Then
+                ElseIf ((dau1 + dau2) Mod 2) <> 0 And Convert.ToInt32(resultRow("valorApostapl3").ToString) = 14 Then
                     missatge = missatge + "El jugador 3 ha encertat que la suma dels daus es senar." & Chr(13) & Chr(10)
                     saldo = Convert.ToInt32(resultRow("saldopl3").ToString)
                     quantitatApostada = Convert.ToInt32(resultRow("quantApostapl3").ToString)
@@ -149,12 +149,12 @@ Public Class partida_daus
                     saldo = saldo - quantitatApostada
                 End If
             ElseIf resultRow("tipusApostapl4").ToString = "2" Then
-                If (dau1 + dau2) Mod 2 = 0 And Convert.ToInt32(resultRow("valorApostapl4").ToString) = 1 Then
+                If (dau1 + dau2) Mod 2 = 0 And Convert.ToInt32(resultRow("valorApostapl4").ToString) = 13 Then
                     missatge = missatge + "El jugador 4 ha encertat que la suma dels daus es parell." & Chr(13) & Chr(10)
                     saldo = Convert.ToInt32(resultRow("saldopl4").ToString)
                     quantitatApostada = Convert.ToInt32(resultRow("quantApostapl4").ToString)
                     saldo = saldo + quantitatApostada
-                ElseIf ((dau1 + dau2) Mod 2) <> 0 And Convert.ToInt32(resultRow("valorApostapl4").ToString) = 2 Then
+                ElseIf ((dau1 + dau2) Mod 2) <> 0 And Convert.ToInt32(resultRow("valorApostapl4").ToString) = 14 Then
                     missatge = missatge + "El jugador 4 ha encertat que la suma dels daus es senar." & Chr(13) & Chr(10)
                     saldo = Convert.ToInt32(resultRow("saldopl4").ToString)
                     quantitatApostada = Convert.ToInt32(resultRow("quantApostapl4").ToString)
@@ -181,7 +181,7 @@ Public Class partida_daus
                 baseDeDades.sql_insert("UPDATE [partides] SET [estat] = 'T',[dataFi]='" + CStr(Now()) + "' WHERE [id]=" + idPartida.ToString)
             Else
                 missatge = "Cap jugador ha realitzat apostes." & Chr(13) & Chr(10)
-                baseDeDades.sql_insert("UPDATE partides SET [dataFi]='" + CStr(Now()) + "',[partidesSenseApostes]=" + partidesSenane.ToString + " WHERE [id]=" + idPartida.ToString)
+                baseDeDades.sql_insert("UPDATE partides SET [n]=1,[dataFi]='" + CStr(Now()) + "',[partidesSenseApostes]=" + partidesSenane.ToString + " WHERE [id]=" + idPartida.ToString)
             End If
         ElseIf missatge <> "" And multijugador = "1" Then
             'Preparem per a la següent ronda

@@ -404,7 +404,7 @@ Public Class partida_ruleta
                 missatge = "Cap jugador ha realitzat apostes." + vbNewLine
                 ' Now() is joined in as text, so the stored date follows the current culture's
                 ' date format. The same holds for every dataFi written in this method.
-                baseDeDades.sql_insert("UPDATE partides SET [dataFi]='" + Now() + "',[partidesSenseApostes]=" + partidesSenseApostesCont.ToString + " WHERE [id]=" + idPartida.ToString)
+                baseDeDades.sql_insert("UPDATE partides SET [n]=1,[dataFi]='" + Now() + "',[partidesSenseApostes]=" + partidesSenseApostesCont.ToString + " WHERE [id]=" + idPartida.ToString)
             End If
 
         ElseIf multijugador = "1" Then
