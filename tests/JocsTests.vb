@@ -56,8 +56,8 @@ Public Class JocsTests
 
     <Fact>
     Public Sub CodisDApostaDeLaRuleta()
-        For Each codis In {({5, 38, 39, 40}), ({42, 43, 36, 1})}
-            For ronda = 1 To 10
+        For Each codis In {({37, 38, 39, 40}), ({41, 42, 43, 44}), ({1, 18, 36, 5})}
+            For ronda = 1 To 100
                 Dim id = PartidaApostada(3, codis.Select(Function(c) {0, c, 10}).ToArray)
                 Dim ruleta As New partida_ruleta
                 Dim numero = CInt(ruleta.tirada_ruleta(id))
@@ -70,19 +70,22 @@ Public Class JocsTests
 
     <Fact>
     Public Sub BlackjackLaBancaDemanaDuesCartesILiquidaElValorDeclarat()
-        Dim id = NovaPartida("jocid,estat,multijugador,idpl1,saldopl1", 2, "O", 1, 7, 100)
+        Dim ids = Enumerable.Range(1, 20).Select(Function(i) NovaPartida("jocid,estat,multijugador,idpl1,saldopl1", 2, "O", 1, 7, 100)).ToList
         Using finestra As New CasinoProva
             finestra.Tic()
             Assert.Contains("Blackjack - Cartes demanades per la banca.", finestra.Panell("registre"))
-            Assert.Equal("J", Valor(id, "estat"))
-            Assert.InRange(CInt(Valor(id, "result1")), 2, 11)
-            Assert.InRange(CInt(Valor(id, "result2")), 2, 11)
-            Assert.Equal(2, Cartes(id).Distinct.Count)
+            For Each id In ids
+                Assert.Equal("J", Valor(id, "estat"))
+                Dim valors = Cartes(id)
+                Assert.Equal(2, valors.Distinct.Count)
+                Dim punts = valors.Select(Function(c) {11, 2, 3, 4, 5, 6, 7, 8, 9, 10, 10, 10, 10}((c - 1) Mod 13))
+                Assert.Equal(punts, {CInt(Valor(id, "result1")), CInt(Valor(id, "result2"))})
+            Next
 
-            Canvia(id, "n,valorApostapl1,quantApostapl1", 2, 3, 10)
+            Canvia(ids(0), "n,valorApostapl1,quantApostapl1", 2, 3, 10)
             finestra.Tic()
             Assert.Contains("El jugador 1 ha perdut davant la banca.", finestra.Panell("registre_blackjack"))
-            Assert.Equal("90", Valor(id, "saldopl1"))
+            Assert.Equal("90", Valor(ids(0), "saldopl1"))
         End Using
     End Sub
 
