@@ -46,19 +46,8 @@ Public MustInherit Class ProvaAmbBaseDeDades
 
     ' The values drawn for a game and kept in aux_partides.
     Protected Function Cartes(ByVal id As String) As Integer()
-        Dim valors As New List(Of Integer)
-        Using connexio As New SqliteConnection("Data Source=" & Path.Combine(carpeta, "netCasino.db"))
-            connexio.Open()
-            Using ordre As New SqliteCommand("SELECT valor FROM aux_partides WHERE idPartida=@p0", connexio)
-                ordre.Parameters.AddWithValue("@p0", id)
-                Using lector = ordre.ExecuteReader()
-                    Do While lector.Read()
-                        valors.Add(CInt(lector(0)))
-                    Loop
-                End Using
-            End Using
-        End Using
-        Return valors.ToArray
+        Dim valors = Executa("SELECT group_concat(valor) FROM aux_partides WHERE idPartida=@p0", id).ToString
+        Return valors.Split({","c}, StringSplitOptions.RemoveEmptyEntries).Select(Function(v) CInt(v)).ToArray
     End Function
 
     Public Sub Dispose() Implements IDisposable.Dispose

@@ -29,9 +29,7 @@ Namespace Microsoft.VisualBasic.PowerPacks
         Protected Overrides Sub OnPaint(ByVal e As System.Windows.Forms.PaintEventArgs)
             MyBase.OnPaint(e)
             For Each forma As Shape In Shapes
-                If TypeOf forma Is RectangleShape Then
-                    e.Graphics.DrawRectangle(System.Drawing.Pens.Black, New System.Drawing.Rectangle(forma.Location, forma.Size))
-                End If
+                e.Graphics.DrawRectangle(System.Drawing.Pens.Black, New System.Drawing.Rectangle(forma.Location, forma.Size))
             Next
         End Sub
     End Class
