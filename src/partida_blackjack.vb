@@ -127,9 +127,9 @@ Public Class partida_blackjack
             saldo = Convert.ToInt32(resultRow.Item("saldopl1").ToString())
             baseDeDades.sql_insert("UPDATE partides SET [saldopl1]=" & saldo.ToString & " WHERE [id]=" & idPartida)
             missatge = missatge & "El jugador 1 ha empatat amb la banca." & vbCrLf
-        ElseIf Convert.ToInt32(resultRow.Item("jugapl1").ToString()) = 1 And (Convert.ToInt32(resultRow.Item("result1").ToString()) + Convert.ToInt32(resultRow.Item("result2").ToString)) > Convert.ToInt32(resultRow.Item("valorApostapl1").ToString) Then
-            ' Reached only after the branches above fail, so only a declared 21 against a higher
-            ' bank total, which with two cards means 22 from two aces. The stake is added.
+        ElseIf Convert.ToInt32(resultRow.Item("jugapl1").ToString()) = 1 And (Convert.ToInt32(resultRow.Item("result1").ToString()) + Convert.ToInt32(resultRow.Item("result2").ToString)) <> Convert.ToInt32(resultRow.Item("valorApostapl1").ToString) Then
+            ' Reached only after the branches above fail, so the bank's total is below the declared
+            ' value, or above a declared 21 (22 from two aces). The stake is added.
             saldo = Convert.ToInt32(resultRow.Item("saldopl1").ToString()) + Convert.ToInt32(resultRow.Item("quantApostapl1").ToString)
             baseDeDades.sql_insert("UPDATE partides SET [saldopl1]=" & saldo.ToString & " WHERE [id]=" & idPartida)
             missatge = missatge & "El jugador 1 guanya a la banca." & vbCrLf
@@ -151,7 +151,7 @@ Public Class partida_blackjack
             saldo = Convert.ToInt32(resultRow.Item("saldopl2").ToString())
             baseDeDades.sql_insert("UPDATE partides SET [saldopl2]=" & saldo.ToString & " WHERE [id]=" & idPartida)
             missatge = missatge & "El jugador 2 ha empatat amb la banca." & vbCrLf
-        ElseIf Convert.ToInt32(resultRow.Item("jugapl2").ToString()) = 1 And (Convert.ToInt32(resultRow.Item("result1").ToString()) + Convert.ToInt32(resultRow.Item("result2").ToString)) > Convert.ToInt32(resultRow.Item("valorApostapl2").ToString) Then
+        ElseIf Convert.ToInt32(resultRow.Item("jugapl2").ToString()) = 1 And (Convert.ToInt32(resultRow.Item("result1").ToString()) + Convert.ToInt32(resultRow.Item("result2").ToString)) <> Convert.ToInt32(resultRow.Item("valorApostapl2").ToString) Then
             saldo = Convert.ToInt32(resultRow.Item("saldopl2").ToString()) + Convert.ToInt32(resultRow.Item("quantApostapl2").ToString)
             baseDeDades.sql_insert("UPDATE partides SET [saldopl2]=" & saldo.ToString & " WHERE [id]=" & idPartida)
             missatge = missatge & "El jugador 2 guanya a la banca." & vbCrLf
@@ -171,7 +171,7 @@ Public Class partida_blackjack
             saldo = Convert.ToInt32(resultRow.Item("saldopl3").ToString())
             baseDeDades.sql_insert("UPDATE partides SET [saldopl3]=" & saldo.ToString & " WHERE [id]=" & idPartida)
             missatge = missatge & "El jugador 3 ha empatat amb la banca." & vbCrLf
-        ElseIf Convert.ToInt32(resultRow.Item("jugapl3").ToString()) = 1 And (Convert.ToInt32(resultRow.Item("result1").ToString()) + Convert.ToInt32(resultRow.Item("result2").ToString)) > Convert.ToInt32(resultRow.Item("valorApostapl3").ToString) Then
+        ElseIf Convert.ToInt32(resultRow.Item("jugapl3").ToString()) = 1 And (Convert.ToInt32(resultRow.Item("result1").ToString()) + Convert.ToInt32(resultRow.Item("result2").ToString)) <> Convert.ToInt32(resultRow.Item("valorApostapl3").ToString) Then
             saldo = Convert.ToInt32(resultRow.Item("saldopl3").ToString()) + Convert.ToInt32(resultRow.Item("quantApostapl3").ToString)
             baseDeDades.sql_insert("UPDATE partides SET [saldopl3]=" & saldo.ToString & " WHERE [id]=" & idPartida)
             missatge = missatge & "El jugador 3 guanya a la banca." & vbCrLf
@@ -191,7 +191,7 @@ Public Class partida_blackjack
             saldo = Convert.ToInt32(resultRow.Item("saldopl4").ToString())
             baseDeDades.sql_insert("UPDATE partides SET [saldopl4]=" & saldo.ToString & " WHERE [id]=" & idPartida)
             missatge = missatge & "El jugador 4 ha empatat amb la banca." & vbCrLf
-        ElseIf Convert.ToInt32(resultRow.Item("jugapl4").ToString()) = 1 And (Convert.ToInt32(resultRow.Item("result1").ToString()) + Convert.ToInt32(resultRow.Item("result2").ToString)) > Convert.ToInt32(resultRow.Item("valorApostapl4").ToString) Then
+        ElseIf Convert.ToInt32(resultRow.Item("jugapl4").ToString()) = 1 And (Convert.ToInt32(resultRow.Item("result1").ToString()) + Convert.ToInt32(resultRow.Item("result2").ToString)) <> Convert.ToInt32(resultRow.Item("valorApostapl4").ToString) Then
             saldo = Convert.ToInt32(resultRow.Item("saldopl4").ToString()) + Convert.ToInt32(resultRow.Item("quantApostapl4").ToString)
             baseDeDades.sql_insert("UPDATE partides SET [saldopl4]=" & saldo.ToString & " WHERE [id]=" & idPartida)
             missatge = missatge & "El jugador 4 guanya a la banca." & vbCrLf

@@ -99,14 +99,15 @@ Public Class JocsTests
     End Sub
 
     <Fact>
-    Public Sub BlackjackPassatDe21BancaMesAltaEmpatIVintIUContraDosAsos()
-        Dim id = PartidaApostada(2, {0, 25, 10}, {0, 18, 10}, {0, 19, 10})
+    Public Sub BlackjackPassatDe21BancaMesAltaEmpatBancaMesBaixaIVintIUContraDosAsos()
+        Dim id = PartidaApostada(2, {0, 25, 10}, {0, 18, 10}, {0, 19, 10}, {0, 20, 10})
         Canvia(id, "result1,result2", 10, 9)
         Dim missatge = New partida_blackjack().comprovaResultats(id, "1")
         Assert.Contains("El jugador 1 ha perdut.", missatge)
         Assert.Contains("El jugador 2 ha perdut davant la banca.", missatge)
         Assert.Contains("El jugador 3 ha empatat amb la banca.", missatge)
-        Assert.Equal({"90", "90", "100"}, {1, 2, 3}.Select(Function(i) Valor(id, "saldopl" & i)))
+        Assert.Contains("El jugador 4 guanya a la banca.", missatge)
+        Assert.Equal({"90", "90", "100", "110"}, {1, 2, 3, 4}.Select(Function(i) Valor(id, "saldopl" & i)))
 
         Dim asos = PartidaApostada(2, {0, 21, 10})
         Canvia(asos, "result1,result2", 11, 11)
