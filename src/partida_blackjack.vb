@@ -63,7 +63,7 @@ Public Class partida_blackjack
         'Generem un valor aleatori
         'Es comprova que no s'hagi utilitzat
         Do
-            random = numeroAleatori(1, 52)
+            random = numeroAleatori(1, 53)
             'Quan el sistema genera una nova carta,
             'desa el seu valor a la taula auxiliar 'aux_partides'.
             'Mitjançant aquesta via, podrem saber si la carta

@@ -59,7 +59,7 @@ Public Class partida_escurabutxaques
             End Select
             missatge = "El jugador guanya. 3 valors iguals."
         ElseIf (num1 = num2 And num2 <> num3) Or (num2 = num3 And num2 <> num1) Or (num1 = num3 And num2 <> num3) Then
-            Select Case num1
+            Select Case If(num2 = num3, num2, num1)
                 Case 1 'Bassos
                     saldo = saldo + 10
                 Case 2

@@ -96,6 +96,16 @@ Public Class JocsTests
         Assert.Equal(52, cartes.Distinct.Count)
         Assert.All(cartes.GroupBy(Function(c) c.Substring(0, c.Length - 1)), Sub(g) Assert.Equal(4, g.Count))
         Assert.Equal(Enumerable.Range(1, 13).Select(Function(n) n.ToString), cartes.Select(Function(c) c.Substring(0, c.Length - 1)).Distinct.OrderBy(Function(c) CInt(c)))
+
+        ' The bank's draws reach every card of the deck, the 52nd too.
+        Dim id = NovaPartida("jocid,estat,multijugador", 2, "J", 1)
+        Dim repartides As New HashSet(Of Integer)
+        For ronda = 1 To 1000
+            Call New partida_blackjack().cartesBanca(id)
+            repartides.UnionWith(Me.Cartes(id))
+            If repartides.Count = 52 Then Exit For
+        Next
+        Assert.Equal(Enumerable.Range(1, 52), repartides.OrderBy(Function(c) c))
     End Sub
 
     <Fact>
@@ -129,7 +139,7 @@ Public Class JocsTests
         Assert.Equal(3, rodets.Length)
         Assert.All(rodets, Sub(r) Assert.InRange(r, 1, 9))
         Dim premi = {100, 75, 50}((rodets(0) - 1) \ 3)
-        If rodets.Distinct.Count = 2 Then premi = {10, 5, 3}((rodets(0) - 1) \ 3)
+        If rodets.Distinct.Count = 2 Then premi = {10, 5, 3}((rodets.First(Function(r) rodets.Count(Function(x) x = r) = 2) - 1) \ 3)
         If rodets.Distinct.Count = 3 Then premi = -1
         Assert.Equal(CStr(100 + premi), Valor(id, "saldopl1"))
     End Sub
@@ -138,7 +148,7 @@ Public Class JocsTests
     Public Sub EscurabutxaquesPagaTresIgualsDosIgualsOCapIgual()
         Dim id = NovaPartida("jocid,estat,multijugador,idpl1,saldopl1", 5, "E", 0, 7, 100)
         Dim saldo = 100
-        For Each tirada In {({1, 1, 1, 100}), ({5, 5, 5, 75}), ({9, 9, 9, 50}), ({2, 2, 7, 10}), ({6, 3, 6, 5}), ({8, 8, 1, 3}), ({1, 2, 3, -1})}
+        For Each tirada In {({1, 1, 1, 100}), ({5, 5, 5, 75}), ({9, 9, 9, 50}), ({2, 2, 7, 10}), ({6, 3, 6, 5}), ({8, 8, 1, 3}), ({7, 2, 2, 10}), ({1, 2, 3, -1})}
             Executa("DELETE FROM aux_partides")
             For r = 0 To 2
                 Executa("INSERT INTO aux_partides (idPartida, valor) VALUES (@p0, @p1)", id, tirada(r))
