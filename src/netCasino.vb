@@ -51,20 +51,21 @@ Public Class netCasino
         ' Aquest mètode gestiona els canvis d'estat de les partides
         ' a cada tic del temporitzador
 
-        Dim reglaNcartes As Integer
-        Dim njugadorsPartida As Integer
+        Dim nouN As Integer
+        Dim nPartida As Integer
         Dim dataAposta As Date
-        Dim reglaJugades As Integer
-        Dim reglaJoga4 As Integer
-        Dim reglaJoga7 As Integer
-        Dim reglaJoga10 As Integer
-        Dim reglaJoga13 As Integer
-        Dim reglaJogada As Integer
+        Dim columnaJugapl As Integer
+        Dim columnaValorAposta As Integer
+        Dim jugapl1 As Integer
+        Dim jugapl2 As Integer
+        Dim jugapl3 As Integer
+        Dim jugapl4 As Integer
+        Dim njugadors As Integer
         Dim partida_daus As partida_daus
         Dim partida_ruleta As partida_ruleta
         Dim partida_blackjack As partida_blackjack
         Dim dataFi As Date
-        Dim reglaJugadors As Integer
+        Dim columnaIdpl As Integer
 
         ' Only the first row of this grouped count is read, so each tick moves at most one state
         ' of multiplayer games. With no ORDER BY, the database decides which state comes first,
@@ -97,11 +98,11 @@ Public Class netCasino
                 ' least one seat filled are switched to 'J'.
                 ds = baseDeDades.sql_query("SELECT * FROM partides WHERE [estat]='O' AND [multijugador]=1")
                 For Each row In ds.Tables.Item(0).Rows
-                    reglaJoga4 = 0
-                    reglaJoga7 = 0
-                    reglaJoga10 = 0
-                    reglaJoga13 = 0
-                    reglaJogada = 0
+                    jugapl1 = 0
+                    jugapl2 = 0
+                    jugapl3 = 0
+                    jugapl4 = 0
+                    njugadors = 0
                     registre.Text = registre.Text & "Hora:" & vbCrLf & Now.ToString & " Canvi d'estat 'O' => 'J' idPartida:" & row("id").ToString
                     registre.Text = registre.Text & vbCrLf
 
@@ -117,15 +118,15 @@ Public Class netCasino
                     ' Comprovem si a la partida paràmetre totes les variables amb informació
                     ' dels jugadors són plenes, escrivint en altres variables de control 
                     ' mitjançant un 0/1 i efectuant la suma de variables a la final.
-                    If Not String.IsNullOrEmpty(row("idpl1").ToString) Then reglaJoga4 = 1
-                    If Not String.IsNullOrEmpty(row("idpl2").ToString) Then reglaJoga7 = 1
-                    If Not String.IsNullOrEmpty(row("idpl3").ToString) Then reglaJoga10 = 1
-                    If Not String.IsNullOrEmpty(row("idpl4").ToString) Then reglaJoga13 = 1
+                    If Not String.IsNullOrEmpty(row("idpl1").ToString) Then jugapl1 = 1
+                    If Not String.IsNullOrEmpty(row("idpl2").ToString) Then jugapl2 = 1
+                    If Not String.IsNullOrEmpty(row("idpl3").ToString) Then jugapl3 = 1
+                    If Not String.IsNullOrEmpty(row("idpl4").ToString) Then jugapl4 = 1
 
                     ' Calculem el número de jugadors que tenen amb informació pròpia
                     ' Serveix per gestionar les condicions de canvi al nou estat
                     ' de joc que es determinen al gestor de base de dades.
-                    reglaJogada = reglaJoga4 + reglaJoga7 + reglaJoga10 + reglaJoga13
+                    njugadors = jugapl1 + jugapl2 + jugapl3 + jugapl4
 
                     ' Canviem l'estat de la partida a "Jugant-se", actualitzem la data de l'aposta 
                     ' i actualitzem el número de jugadors que conté i en quins llocs asseguts.
@@ -134,9 +135,9 @@ Public Class netCasino
                     ' que s'uneixen.
 
                     baseDeDades.sql_insert("UPDATE [partides] SET [estat] = 'J',[dataAposta]='" & Now & _
-                                            "',[njugadors]=" & reglaJogada.ToString & ",[jugapl1]=" & reglaJoga4.ToString & _
-                                            ",[jugapl2]=" & reglaJoga7.ToString & ",[jugapl3]=" & reglaJoga10.ToString & _
-                                            ",[jugapl4]=" & reglaJoga13.ToString & _
+                                            "',[njugadors]=" & njugadors.ToString & ",[jugapl1]=" & jugapl1.ToString & _
+                                            ",[jugapl2]=" & jugapl2.ToString & ",[jugapl3]=" & jugapl3.ToString & _
+                                            ",[jugapl4]=" & jugapl4.ToString & _
                                             " WHERE [id]=" & row("id").ToString)
 
                 Next
@@ -168,15 +169,15 @@ Public Class netCasino
                     ' porta un temps superior al determinat com a límit d'espera d'acció per un usuari
                     ' en cas afirmatiu, treiem una tirada del joc a la que està asignada.
                     dataAposta = Convert.ToDateTime(row("dataAposta").ToString)
-                    ' Both variables start from n. reglaNcartes is the running counter raised for
-                    ' each timed-out seat and written back to the row. njugadorsPartida keeps the
+                    ' Both variables start from n. nouN is the running counter raised for
+                    ' each timed-out seat and written back to the row. nPartida keeps the
                     ' value as read, for the comparison.
-                    reglaNcartes = Convert.ToInt32(row("n").ToString)
-                    njugadorsPartida = Convert.ToInt32(row("n").ToString)
+                    nouN = Convert.ToInt32(row("n").ToString)
+                    nPartida = Convert.ToInt32(row("n").ToString)
                     ' A game runs once its counter n is greater than njugadors. For example, with
                     ' njugadors 2 and n 2 it waits. If one seat then times out, n becomes 3 and
                     ' the game runs on a later tick. The estat check repeats the WHERE filter.
-                    If njugadorsPartida > Convert.ToInt32(row("njugadors").ToString) And row("estat").ToString = "J" Then
+                    If nPartida > Convert.ToInt32(row("njugadors").ToString) And row("estat").ToString = "J" Then
 
                         registre.Text = registre.Text & "Hora:" & vbCrLf & Now.ToString & " idPartida:" & row("id").ToString & " Executa JOC" & vbCrLf
 
@@ -227,31 +228,31 @@ Public Class netCasino
                         ' Si algun usuari es passa el temps de resposta amb alguna aposta
                         ' pròpia determinada al sistema, le seva aposta desapareix i 
                         ' no serà vàlida per a la partida
-                        reglaJugadors = 8
-                        reglaJugades = 10
-                        reglaJogada = 12
+                        columnaIdpl = 8
+                        columnaJugapl = 10
+                        columnaValorAposta = 12
                         ' Seat columns are read by position from SELECT *. Starting at 8, 10 and
                         ' 12 and stepping by 6, the four passes read columns 8/14/20/26,
                         ' 10/16/22/28 and 12/18/24/30. Reordering or inserting columns in partides
                         ' changes which fields these reads hit.
                         For i = 1 To 4
-                            If Not (String.IsNullOrEmpty(row(reglaJugadors).ToString) And (Not row(reglaJugadors).ToString = "0")) Then
-                                If row(reglaJugades).ToString = "1" Then
-                                    If (String.IsNullOrEmpty(row(reglaJogada).ToString) Or row(reglaJogada).ToString = "0") Then
+                            If Not (String.IsNullOrEmpty(row(columnaIdpl).ToString) And (Not row(columnaIdpl).ToString = "0")) Then
+                                If row(columnaJugapl).ToString = "1" Then
+                                    If (String.IsNullOrEmpty(row(columnaValorAposta).ToString) Or row(columnaValorAposta).ToString = "0") Then
                                         ' Each seat counted here adds 1 to n, so enough timed-out
                                         ' seats lift n above njugadors and release the game
                                         ' without waiting for those players.
-                                        reglaNcartes = reglaNcartes + 1
-                                        If reglaJugadors = 8 Then
+                                        nouN = nouN + 1
+                                        If columnaIdpl = 8 Then
                                             baseDeDades.sql_insert("UPDATE [partides] SET [jugapl1]=0 WHERE [id]=" & row(0).ToString)
                                             registre.Text = registre.Text & "Jugador 1 amb temps d'aposta excedit." & vbCrLf & vbCrLf
-                                        ElseIf reglaJugadors = 14 Then
+                                        ElseIf columnaIdpl = 14 Then
                                             baseDeDades.sql_insert("UPDATE [partides] SET [jugapl2]=0 WHERE [id]=" & row(0).ToString)
                                             registre.Text = registre.Text & "Jugador 2 amb temps d'aposta excedit." & vbCrLf & vbCrLf
-                                        ElseIf reglaJugadors = 20 Then
+                                        ElseIf columnaIdpl = 20 Then
                                             baseDeDades.sql_insert("UPDATE [partides] SET [jugapl3]=0 WHERE [id]=" & row(0).ToString)
                                             registre.Text = registre.Text & "Jugador 3 amb temps d'aposta excedit." & vbCrLf & vbCrLf
-                                        ElseIf reglaJugadors = 26 Then
+                                        ElseIf columnaIdpl = 26 Then
                                             baseDeDades.sql_insert("UPDATE [partides] SET [jugapl4]=0 WHERE [id]=" & row(0).ToString)
                                             registre.Text = registre.Text & "Jugador 4 amb temps d'aposta excedit." & vbCrLf & vbCrLf
                                         End If
@@ -262,13 +263,13 @@ Public Class netCasino
 
 
                             End If
-                            reglaJugadors = reglaJugadors + 6
-                            reglaJugades = reglaJugades + 6
-                            reglaJogada = reglaJogada + 6
+                            columnaIdpl = columnaIdpl + 6
+                            columnaJugapl = columnaJugapl + 6
+                            columnaValorAposta = columnaValorAposta + 6
                         Next
                         ' n is written even when no seat was counted, and then it keeps the value
                         ' it had.
-                        baseDeDades.sql_insert("UPDATE [partides] SET [n]=" & reglaNcartes.ToString & " WHERE [id]=" & row(0).ToString)
+                        baseDeDades.sql_insert("UPDATE [partides] SET [n]=" & nouN.ToString & " WHERE [id]=" & row(0).ToString)
                     End If
 
                 Next
@@ -333,7 +334,7 @@ Public Class netCasino
         Else
             registre.Text = registre.Text & "Hora:" & Now.ToString & vbCrLf & "No hi han partides." & vbCrLf
         End If
-        '  6. Jocs d'un jugador
+        ' Jocs d'un jugador
 
         ' Determinem el número de partides que hi ha
         ' en estat Oberta per a jocs d'un sol jugador
@@ -410,11 +411,10 @@ Public Class netCasino
                 ' Si es detecta una partida que s'està jugant amb un jugador
                 ' es decideix si es treu una carta per a aquest tipus de jocs o es
                 ' passa al motor de ruleta i s'acaba la partida al seu torn segons l'id de joc
-                njugadorsPartida = Convert.ToInt32(row("n").ToString)
-                reglaNcartes = Convert.ToInt32(row("n").ToString)
+                nPartida = Convert.ToInt32(row("n").ToString)
                 ' This uses the same trigger rule as multiplayer, n greater than njugadors. There
                 ' is no bet timeout for single-player games.
-                If njugadorsPartida > Convert.ToInt32(row("njugadors").ToString) And row("estat").ToString = "J" Then
+                If nPartida > Convert.ToInt32(row("njugadors").ToString) And row("estat").ToString = "J" Then
 
                     registre_jugador.Text = registre_jugador.Text & "Hora:" & Now.ToString & " idPartida:" & row("id").ToString & " Executa JOC" & vbCrLf
 
