@@ -30,29 +30,29 @@ Public Class partida_daus
         If resultRow("jugapl1").ToString = "1" Then
             If resultRow("tipusApostapl1").ToString = "1" Then
                 If Convert.ToInt32(resultRow("valorApostapl1").ToString) = dau1 + dau2 Then
-                    missatge = missatge + "El jugador 1 ha encertat el número dels daus." & Chr(13) & Chr(10)
+                    missatge = missatge + "El jugador 1 ha encertat el número dels daus." & vbCrLf
                     saldo = Convert.ToInt32(resultRow("saldopl1").ToString)
                     quantitatApostada = Convert.ToInt32(resultRow("quantApostapl1").ToString)
                     saldo = saldo + quantitatApostada
                 Else
-                    missatge = missatge + "El jugador 1 no ha encertat el número dels daus." & Chr(13) & Chr(10)
+                    missatge = missatge + "El jugador 1 no ha encertat el número dels daus." & vbCrLf
                     saldo = Convert.ToInt32(resultRow("saldopl1").ToString)
                     quantitatApostada = Convert.ToInt32(resultRow("quantApostapl1").ToString)
                     saldo = saldo - quantitatApostada
                 End If
             ElseIf resultRow("tipusApostapl1").ToString = "2" Then
                 If (dau1 + dau2) Mod 2 = 0 And Convert.ToInt32(resultRow("valorApostapl1").ToString) = 13 Then ' Fins a 13 correspon als parells
-                    missatge = missatge + "El jugador 1 ha encertat que la suma dels daus es parell." & Chr(13) & Chr(10)
+                    missatge = missatge + "El jugador 1 ha encertat que la suma dels daus es parell." & vbCrLf
                     saldo = Convert.ToInt32(resultRow("saldopl1").ToString)
                     quantitatApostada = Convert.ToInt32(resultRow("quantApostapl1").ToString)
                     saldo = saldo + quantitatApostada
                 ElseIf ((dau1 + dau2) Mod 2) <> 0 And Convert.ToInt32(resultRow("valorApostapl1").ToString) = 14 Then 'A partir de 14 correspon als senars
-                    missatge = missatge + "El jugador 1 ha encertat que la suma dels daus es senar." & Chr(13) & Chr(10)
+                    missatge = missatge + "El jugador 1 ha encertat que la suma dels daus es senar." & vbCrLf
                     saldo = Convert.ToInt32(resultRow("saldopl1").ToString)
                     quantitatApostada = Convert.ToInt32(resultRow("quantApostapl1").ToString)
                     saldo = saldo + quantitatApostada
                 Else
-                    missatge = missatge + "El jugador 1 no ha encertat si la suma dels daus era parell/senar." & Chr(13) & Chr(10)
+                    missatge = missatge + "El jugador 1 no ha encertat si la suma dels daus era parell/senar." & vbCrLf
                     saldo = Convert.ToInt32(resultRow("saldopl1").ToString)
                     quantitatApostada = Convert.ToInt32(resultRow("quantApostapl1").ToString)
                     saldo = saldo - quantitatApostada
@@ -66,29 +66,29 @@ Public Class partida_daus
         If resultRow("jugapl2").ToString = "1" Then
             If resultRow("tipusApostapl2").ToString = "1" Then
                 If Convert.ToInt32(resultRow("valorApostapl2").ToString) = dau1 + dau2 Then
-                    missatge = missatge + "El jugador 2 ha encertat el número dels daus." & Chr(13) & Chr(10)
+                    missatge = missatge + "El jugador 2 ha encertat el número dels daus." & vbCrLf
                     saldo = Convert.ToInt32(resultRow("saldopl2").ToString)
                     quantitatApostada = Convert.ToInt32(resultRow("quantApostapl2").ToString)
                     saldo = saldo + quantitatApostada
                 Else
-                    missatge = missatge + "El jugador 2 no ha encertat el número dels daus." & Chr(13) & Chr(10)
+                    missatge = missatge + "El jugador 2 no ha encertat el número dels daus." & vbCrLf
                     saldo = Convert.ToInt32(resultRow("saldopl2").ToString)
                     quantitatApostada = Convert.ToInt32(resultRow("quantApostapl2").ToString)
                     saldo = saldo - quantitatApostada
                 End If
             ElseIf resultRow("tipusApostapl2").ToString = "2" Then
                 If (dau1 + dau2) Mod 2 = 0 And Convert.ToInt32(resultRow("valorApostapl2").ToString) = 13 Then
-                    missatge = missatge + "El jugador 2 ha encertat que la suma dels daus es parell." & Chr(13) & Chr(10)
+                    missatge = missatge + "El jugador 2 ha encertat que la suma dels daus es parell." & vbCrLf
                     saldo = Convert.ToInt32(resultRow("saldopl2").ToString)
                     quantitatApostada = Convert.ToInt32(resultRow("quantApostapl2").ToString)
                     saldo = saldo + quantitatApostada
                 ElseIf ((dau1 + dau2) Mod 2) <> 0 And Convert.ToInt32(resultRow("valorApostapl2").ToString) = 14 Then
-                    missatge = missatge + "El jugador 2 ha encertat que la suma dels daus es senar." & Chr(13) & Chr(10)
+                    missatge = missatge + "El jugador 2 ha encertat que la suma dels daus es senar." & vbCrLf
                     saldo = Convert.ToInt32(resultRow("saldopl2").ToString)
                     quantitatApostada = Convert.ToInt32(resultRow("quantApostapl2").ToString)
                     saldo = saldo + quantitatApostada
                 Else
-                    missatge = missatge + "El jugador 2 no ha encertat si la suma dels daus era parell/senar." & Chr(13) & Chr(10)
+                    missatge = missatge + "El jugador 2 no ha encertat si la suma dels daus era parell/senar." & vbCrLf
                     saldo = Convert.ToInt32(resultRow("saldopl2").ToString)
                     quantitatApostada = Convert.ToInt32(resultRow("quantApostapl2").ToString)
                     saldo = saldo - quantitatApostada
@@ -102,29 +102,29 @@ Public Class partida_daus
         If resultRow("jugapl3").ToString = "1" Then
             If resultRow("tipusApostapl3").ToString = "1" Then
                 If Convert.ToInt32(resultRow("valorApostapl3").ToString) = dau1 + dau2 Then
-                    missatge = missatge + "El jugador 3 ha encertat el número dels daus." & Chr(13) & Chr(10)
+                    missatge = missatge + "El jugador 3 ha encertat el número dels daus." & vbCrLf
                     saldo = Convert.ToInt32(resultRow("saldopl3").ToString)
                     quantitatApostada = Convert.ToInt32(resultRow("quantApostapl3").ToString)
                     saldo = saldo + quantitatApostada
                 Else
-                    missatge = missatge + "El jugador 3 no ha encertat el número dels daus." & Chr(13) & Chr(10)
+                    missatge = missatge + "El jugador 3 no ha encertat el número dels daus." & vbCrLf
                     saldo = Convert.ToInt32(resultRow("saldopl3").ToString)
                     quantitatApostada = Convert.ToInt32(resultRow("quantApostapl3").ToString)
                     saldo = saldo - quantitatApostada
                 End If
             ElseIf resultRow("tipusApostapl3").ToString = "2" Then
                 If (dau1 + dau2) Mod 2 = 0 And Convert.ToInt32(resultRow("valorApostapl3").ToString) = 13 Then
-                    missatge = missatge + "El jugador 3 ha encertat que la suma dels daus es parell." & Chr(13) & Chr(10)
+                    missatge = missatge + "El jugador 3 ha encertat que la suma dels daus es parell." & vbCrLf
                     saldo = Convert.ToInt32(resultRow("saldopl3").ToString)
                     quantitatApostada = Convert.ToInt32(resultRow("quantApostapl3").ToString)
                     saldo = saldo + quantitatApostada
                 ElseIf ((dau1 + dau2) Mod 2) <> 0 And Convert.ToInt32(resultRow("valorApostapl3").ToString) = 14 Then
-                    missatge = missatge + "El jugador 3 ha encertat que la suma dels daus es senar." & Chr(13) & Chr(10)
+                    missatge = missatge + "El jugador 3 ha encertat que la suma dels daus es senar." & vbCrLf
                     saldo = Convert.ToInt32(resultRow("saldopl3").ToString)
                     quantitatApostada = Convert.ToInt32(resultRow("quantApostapl3").ToString)
                     saldo = saldo + quantitatApostada
                 Else
-                    missatge = missatge + "El jugador 3 no ha encertat si la suma dels daus era parell/senar." & Chr(13) & Chr(10)
+                    missatge = missatge + "El jugador 3 no ha encertat si la suma dels daus era parell/senar." & vbCrLf
                     saldo = Convert.ToInt32(resultRow("saldopl3").ToString)
                     quantitatApostada = Convert.ToInt32(resultRow("quantApostapl3").ToString)
                     saldo = saldo - quantitatApostada
@@ -138,29 +138,29 @@ Public Class partida_daus
         If resultRow("jugapl4").ToString = "1" Then
             If resultRow("tipusApostapl4").ToString = "1" Then
                 If Convert.ToInt32(resultRow("valorApostapl4").ToString) = dau1 + dau2 Then
-                    missatge = missatge + "El jugador 4 ha encertat el número dels daus." & Chr(13) & Chr(10)
+                    missatge = missatge + "El jugador 4 ha encertat el número dels daus." & vbCrLf
                     saldo = Convert.ToInt32(resultRow("saldopl4").ToString)
                     quantitatApostada = Convert.ToInt32(resultRow("quantApostapl4").ToString)
                     saldo = saldo + quantitatApostada
                 Else
-                    missatge = missatge + "El jugador 4 no ha encertat el número dels daus." & Chr(13) & Chr(10)
+                    missatge = missatge + "El jugador 4 no ha encertat el número dels daus." & vbCrLf
                     saldo = Convert.ToInt32(resultRow("saldopl4").ToString)
                     quantitatApostada = Convert.ToInt32(resultRow("quantApostapl4").ToString)
                     saldo = saldo - quantitatApostada
                 End If
             ElseIf resultRow("tipusApostapl4").ToString = "2" Then
                 If (dau1 + dau2) Mod 2 = 0 And Convert.ToInt32(resultRow("valorApostapl4").ToString) = 13 Then
-                    missatge = missatge + "El jugador 4 ha encertat que la suma dels daus es parell." & Chr(13) & Chr(10)
+                    missatge = missatge + "El jugador 4 ha encertat que la suma dels daus es parell." & vbCrLf
                     saldo = Convert.ToInt32(resultRow("saldopl4").ToString)
                     quantitatApostada = Convert.ToInt32(resultRow("quantApostapl4").ToString)
                     saldo = saldo + quantitatApostada
                 ElseIf ((dau1 + dau2) Mod 2) <> 0 And Convert.ToInt32(resultRow("valorApostapl4").ToString) = 14 Then
-                    missatge = missatge + "El jugador 4 ha encertat que la suma dels daus es senar." & Chr(13) & Chr(10)
+                    missatge = missatge + "El jugador 4 ha encertat que la suma dels daus es senar." & vbCrLf
                     saldo = Convert.ToInt32(resultRow("saldopl4").ToString)
                     quantitatApostada = Convert.ToInt32(resultRow("quantApostapl4").ToString)
                     saldo = saldo + quantitatApostada
                 Else
-                    missatge = missatge + "El jugador 4 no ha encertat si la suma dels daus era parell/senar." & Chr(13) & Chr(10)
+                    missatge = missatge + "El jugador 4 no ha encertat si la suma dels daus era parell/senar." & vbCrLf
                     saldo = Convert.ToInt32(resultRow("saldopl4").ToString)
                     quantitatApostada = Convert.ToInt32(resultRow("quantApostapl4").ToString)
                     saldo = saldo - quantitatApostada
@@ -174,14 +174,14 @@ Public Class partida_daus
             'Ningú ha apostat
             'Preparem per a la següent ronda
             ds = baseDeDades.sql_query("SELECT [partidesSenseApostes] FROM partides WHERE [id]=" + idPartida.ToString)
-            Dim partidesSenane As Integer = Convert.ToInt32(ds.Tables(0).Rows(0)("partidesSenseApostes").ToString) + 1 'Comprovem a veure si ja ha estat 4 vegades sense apostar el 4 jugadors
-            If partidesSenane >= 4 Then
+            Dim partidesSenseApostes As Integer = Convert.ToInt32(ds.Tables(0).Rows(0)("partidesSenseApostes").ToString) + 1 'Comprovem a veure si ja ha estat 4 vegades sense apostar el 4 jugadors
+            If partidesSenseApostes >= 4 Then
                 'Ningú ha jugat en 4 ocasions, acabem la partida
-                missatge = "Cap jugador ha realitzat apostes. Partida Finalitzada." & Chr(13) & Chr(10)
+                missatge = "Cap jugador ha realitzat apostes. Partida Finalitzada." & vbCrLf
                 baseDeDades.sql_insert("UPDATE [partides] SET [estat] = 'T',[dataFi]='" + CStr(Now()) + "' WHERE [id]=" + idPartida.ToString)
             Else
-                missatge = "Cap jugador ha realitzat apostes." & Chr(13) & Chr(10)
-                baseDeDades.sql_insert("UPDATE partides SET [n]=1,[dataFi]='" + CStr(Now()) + "',[partidesSenseApostes]=" + partidesSenane.ToString + " WHERE [id]=" + idPartida.ToString)
+                missatge = "Cap jugador ha realitzat apostes." & vbCrLf
+                baseDeDades.sql_insert("UPDATE partides SET [n]=1,[dataFi]='" + CStr(Now()) + "',[partidesSenseApostes]=" + partidesSenseApostes.ToString + " WHERE [id]=" + idPartida.ToString)
             End If
         ElseIf missatge <> "" And multijugador = "1" Then
             'Preparem per a la següent ronda
