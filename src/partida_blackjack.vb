@@ -56,33 +56,32 @@ Public Class partida_blackjack
     Private Function demanaCarta(ByVal vIdPartida As String) As Integer
         'Variables que utilitzarem en la funció
         Dim carta As String
-        Dim random As Integer
-        Dim variableBucle As Boolean = False
+        Dim numeroCarta As Integer
+        Dim cartaNova As Boolean = False
 
 
         'Generem un valor aleatori
         'Es comprova que no s'hagi utilitzat
         Do
-            random = numeroAleatori(1, 53)
+            numeroCarta = numeroAleatori(1, 53)
             'Quan el sistema genera una nova carta,
             'desa el seu valor a la taula auxiliar 'aux_partides'.
             'Mitjançant aquesta via, podrem saber si la carta
             'generada ja ha estat utilitzada al joc
-            ds = baseDeDades.sql_query("SELECT COUNT(*) FROM aux_partides WHERE [valor]=" & random.ToString & " AND [idPartida]=" & vIdPartida)
+            ds = baseDeDades.sql_query("SELECT COUNT(*) FROM aux_partides WHERE [valor]=" & numeroCarta.ToString & " AND [idPartida]=" & vIdPartida)
             ' The draw repeats until a value has no row for this game in aux_partides, then
             ' records it so later draws skip it. The loop ends only while an unused value remains.
             If ds.Tables(0).Rows(0).Item(0).ToString = "0" Then
-                baseDeDades.sql_insert("INSERT INTO [aux_partides] ([idPartida],[valor]) VALUES (" & vIdPartida & "," & random.ToString & ")")
-                variableBucle = True
+                baseDeDades.sql_insert("INSERT INTO [aux_partides] ([idPartida],[valor]) VALUES (" & vIdPartida & "," & numeroCarta.ToString & ")")
+                cartaNova = True
             End If
-        Loop Until variableBucle
+        Loop Until cartaNova
 
-        carta = baralla.demanaCarta(random)
+        carta = baralla.demanaCarta(numeroCarta)
 
         'Ampliant aquest programa, es pot retornar el pal i la carta. Per
         'als efectes del nostre joc, nomès retornem el número de carta.
-        Dim cartaValor As Integer = puntsCarta(Mid(carta, 1, Len(carta) - 1))
-        Return cartaValor
+        Return puntsCarta(Mid(carta, 1, Len(carta) - 1))
 
     End Function
 
