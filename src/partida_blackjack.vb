@@ -96,7 +96,7 @@ Public Class partida_blackjack
         idPartida = idValid(idPartida)
 
         'Mètode per a carregar les dades de la partida.
-        ds = baseDeDades.sql_query("SELECT * FROM partides WHERE [id]=" & idPartida.ToString())
+        ds = baseDeDades.sql_query("SELECT * FROM partides WHERE [id]=" & idPartida)
         ' With no matching row, as when idValid returned NULL, Rows(0) throws. The row is read
         ' once, so every balance below starts from the values stored before this call.
         resultRow = ds.Tables(0).Rows(0)
@@ -202,24 +202,24 @@ Public Class partida_blackjack
         If missatge = "" Then
             ' An empty message means no player branch matched, and that is counted as a round
             ' without bets.
-            ds = baseDeDades.sql_query("SELECT [partidesSenseApostes] FROM partides WHERE [id]=" & idPartida.ToString())
+            ds = baseDeDades.sql_query("SELECT [partidesSenseApostes] FROM partides WHERE [id]=" & idPartida)
             ' The stored count plus this round. A stored 3 gives 4 and ends the game with estat
             ' 'T'.
             Dim partidesSenseApostes As Integer = Convert.ToInt32(ds.Tables(0).Rows(0).Item("partidesSenseApostes").ToString()) + 1
 
             If partidesSenseApostes >= 4 Then
                 missatge = "Cap jugador ha realitzat apostes. Partida Finalitzada." & vbCrLf
-                baseDeDades.sql_insert("UPDATE [partides] SET [estat] = 'T',[dataFi]='" & Now() & "' WHERE [id]=" & idPartida.ToString)
+                baseDeDades.sql_insert("UPDATE [partides] SET [estat] = 'T',[dataFi]='" & Now() & "' WHERE [id]=" & idPartida)
             Else
                 missatge = "Cap jugador ha realitzat apostes." & vbCrLf
-                baseDeDades.sql_insert("UPDATE partides SET [dataFi]='" & Now() & "',[partidesSenseApostes]=" & partidesSenseApostes.ToString & " WHERE [id]=" & idPartida.ToString)
+                baseDeDades.sql_insert("UPDATE partides SET [dataFi]='" & Now() & "',[partidesSenseApostes]=" & partidesSenseApostes.ToString & " WHERE [id]=" & idPartida)
             End If
         ElseIf missatge <> "" And multijugador = "1" Then
             'Cas joc multijugador.
-            baseDeDades.sql_insert("UPDATE [partides] SET [n]=1, [dataFi]='" & Now() & "',[dataAposta]=NULL, [partidesSenseApostes]=0 WHERE [id]=" & idPartida.ToString)
+            baseDeDades.sql_insert("UPDATE [partides] SET [n]=1, [dataFi]='" & Now() & "',[dataAposta]=NULL, [partidesSenseApostes]=0 WHERE [id]=" & idPartida)
         ElseIf missatge <> "" And multijugador = "0" Then
             'Cas joc d'un sol jugador.
-            baseDeDades.sql_insert("UPDATE [partides] SET [n]=1,[estat]='A',[dataFi]='" & Now() & "',[dataAposta]=NULL, [partidesSenseApostes]=0 WHERE [id]=" & idPartida.ToString)
+            baseDeDades.sql_insert("UPDATE [partides] SET [n]=1,[estat]='A',[dataFi]='" & Now() & "',[dataAposta]=NULL, [partidesSenseApostes]=0 WHERE [id]=" & idPartida)
         End If
         ' With a non-empty message, "1" keeps estat and "0" sets it to 'A'. Both reset the count
         ' of rounds without bets to 0. Any other multijugador value writes no round state.
@@ -230,14 +230,14 @@ Public Class partida_blackjack
     Public Sub finalitzaRonda(ByVal idPartida As String)
         idPartida = idValid(idPartida)
         'Canviem l'estat a 'A'.
-        baseDeDades.sql_insert("UPDATE partides SET [estat]='A' WHERE [id]=" & idPartida.ToString)
+        baseDeDades.sql_insert("UPDATE partides SET [estat]='A' WHERE [id]=" & idPartida)
     End Sub
 
     Public Sub novaRonda(ByVal idPartida As String)
         idPartida = idValid(idPartida)
         ' Clears every bet and both bank cards and reopens the round with estat 'O'. The jugapl
         ' and saldo columns stay, and aux_partides is left for cartesBanca to clear.
-        Me.baseDeDades.sql_insert("UPDATE partides SET [estat]='O',[dataFi]=NULL,[tipusApostapl1]=0,[valorApostapl1]=0,[quantApostapl1]=0,[tipusApostapl2]=0,[valorApostapl2]=0,[quantApostapl2]=0,[tipusApostapl3]=0,[valorApostapl3]=0,[quantApostapl3]=0,[tipusApostapl4]=0,[valorApostapl4]=0,[quantApostapl4]=0, [result1]=0, [result2]=0 WHERE [id]=" & idPartida.ToString)
+        Me.baseDeDades.sql_insert("UPDATE partides SET [estat]='O',[dataFi]=NULL,[tipusApostapl1]=0,[valorApostapl1]=0,[quantApostapl1]=0,[tipusApostapl2]=0,[valorApostapl2]=0,[quantApostapl2]=0,[tipusApostapl3]=0,[valorApostapl3]=0,[quantApostapl3]=0,[tipusApostapl4]=0,[valorApostapl4]=0,[quantApostapl4]=0, [result1]=0, [result2]=0 WHERE [id]=" & idPartida)
     End Sub
 
     ''''''''''''''''''''''''''''''''''''''''''''''''''''''''''''''''''''''

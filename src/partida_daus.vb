@@ -23,7 +23,7 @@ Public Class partida_daus
         'Aquesta funció comproba la quantitat guanyada/perduda pels jugadors 
 
         idPartida = idNumeric(idPartida)
-        ds = baseDeDades.sql_query("SELECT * FROM partides WHERE [id]=" + idPartida.ToString)
+        ds = baseDeDades.sql_query("SELECT * FROM partides WHERE [id]=" + idPartida)
         resultRow = ds.Tables(0).Rows(0)
         missatge = ""
         'Jugador 1
@@ -60,7 +60,7 @@ Public Class partida_daus
             Else
                 saldo = Convert.ToInt32(resultRow("saldopl1").ToString)
             End If
-            baseDeDades.sql_insert("UPDATE [partides] SET [saldopl1]=" + saldo.ToString + " WHERE [id]=" + idPartida.ToString)
+            baseDeDades.sql_insert("UPDATE [partides] SET [saldopl1]=" + saldo.ToString + " WHERE [id]=" + idPartida)
         End If
         'Jugador 2
         If resultRow("jugapl2").ToString = "1" Then
@@ -96,7 +96,7 @@ Public Class partida_daus
             Else
                 saldo = Convert.ToInt32(resultRow("saldopl2").ToString)
             End If
-            baseDeDades.sql_insert("UPDATE [partides] SET [saldopl2]=" + saldo.ToString + " WHERE [id]=" + idPartida.ToString)
+            baseDeDades.sql_insert("UPDATE [partides] SET [saldopl2]=" + saldo.ToString + " WHERE [id]=" + idPartida)
         End If
         'Jugador 3
         If resultRow("jugapl3").ToString = "1" Then
@@ -132,7 +132,7 @@ Public Class partida_daus
             Else
                 saldo = Convert.ToInt32(resultRow("saldopl3").ToString)
             End If
-            baseDeDades.sql_insert("UPDATE [partides] SET [saldopl3]=" + saldo.ToString + " WHERE [id]=" + idPartida.ToString)
+            baseDeDades.sql_insert("UPDATE [partides] SET [saldopl3]=" + saldo.ToString + " WHERE [id]=" + idPartida)
         End If
         'Jugador 4
         If resultRow("jugapl4").ToString = "1" Then
@@ -168,41 +168,41 @@ Public Class partida_daus
             Else
                 saldo = Convert.ToInt32(resultRow("saldopl4").ToString)
             End If
-            baseDeDades.sql_insert("UPDATE [partides] SET [saldopl4]=" + saldo.ToString + " WHERE [id]=" + idPartida.ToString)
+            baseDeDades.sql_insert("UPDATE [partides] SET [saldopl4]=" + saldo.ToString + " WHERE [id]=" + idPartida)
         End If
         If missatge = "" Then
             'Ningú ha apostat
             'Preparem per a la següent ronda
-            ds = baseDeDades.sql_query("SELECT [partidesSenseApostes] FROM partides WHERE [id]=" + idPartida.ToString)
+            ds = baseDeDades.sql_query("SELECT [partidesSenseApostes] FROM partides WHERE [id]=" + idPartida)
             Dim partidesSenseApostes As Integer = Convert.ToInt32(ds.Tables(0).Rows(0)("partidesSenseApostes").ToString) + 1 'Comprovem a veure si ja ha estat 4 vegades sense apostar el 4 jugadors
             If partidesSenseApostes >= 4 Then
                 'Ningú ha jugat en 4 ocasions, acabem la partida
                 missatge = "Cap jugador ha realitzat apostes. Partida Finalitzada." & vbCrLf
-                baseDeDades.sql_insert("UPDATE [partides] SET [estat] = 'T',[dataFi]='" + CStr(Now()) + "' WHERE [id]=" + idPartida.ToString)
+                baseDeDades.sql_insert("UPDATE [partides] SET [estat] = 'T',[dataFi]='" + CStr(Now()) + "' WHERE [id]=" + idPartida)
             Else
                 missatge = "Cap jugador ha realitzat apostes." & vbCrLf
-                baseDeDades.sql_insert("UPDATE partides SET [n]=1,[dataFi]='" + CStr(Now()) + "',[partidesSenseApostes]=" + partidesSenseApostes.ToString + " WHERE [id]=" + idPartida.ToString)
+                baseDeDades.sql_insert("UPDATE partides SET [n]=1,[dataFi]='" + CStr(Now()) + "',[partidesSenseApostes]=" + partidesSenseApostes.ToString + " WHERE [id]=" + idPartida)
             End If
         ElseIf missatge <> "" And multijugador = "1" Then
             'Preparem per a la següent ronda
-            baseDeDades.sql_insert("UPDATE [partides] SET [n]=1, [dataFi]='" + CStr(Now()) + "',[dataAposta]=NULL, [partidesSenseApostes]=0 WHERE [id]=" + idPartida.ToString)
+            baseDeDades.sql_insert("UPDATE [partides] SET [n]=1, [dataFi]='" + CStr(Now()) + "',[dataAposta]=NULL, [partidesSenseApostes]=0 WHERE [id]=" + idPartida)
             missatge = "Ronda finalitzada."
         ElseIf missatge <> "" And multijugador = "0" Then 'Si re jugador és el que ha apostat, la partida acabarà aquí.
             'Finalitzem la partida
-            baseDeDades.sql_insert("UPDATE [partides] SET [n]=1,[estat]='A',[dataFi]='" + CStr(Now()) + "',[dataAposta]=NULL, [partidesSenseApostes]=0 WHERE [id]=" + idPartida.ToString)
+            baseDeDades.sql_insert("UPDATE [partides] SET [n]=1,[estat]='A',[dataFi]='" + CStr(Now()) + "',[dataAposta]=NULL, [partidesSenseApostes]=0 WHERE [id]=" + idPartida)
             missatge = "Ronda finalitzada."
         End If
         Return missatge
     End Function
     Public Sub finalitzaRonda(ByVal idPartida As String)
         idPartida = idNumeric(idPartida)
-        baseDeDades.sql_insert("UPDATE partides SET [estat]='A' WHERE [id]=" + idPartida.ToString)
+        baseDeDades.sql_insert("UPDATE partides SET [estat]='A' WHERE [id]=" + idPartida)
     End Sub
     Private Shared Function idNumeric(ByVal idPartida As String) As String
         Return Long.Parse(idPartida, System.Globalization.NumberStyles.Integer, System.Globalization.CultureInfo.InvariantCulture).ToString(System.Globalization.CultureInfo.InvariantCulture)
     End Function
     Public Sub novaRonda(ByVal idPartida As String)
         idPartida = idNumeric(idPartida)
-        baseDeDades.sql_insert("UPDATE partides SET [estat]='O',[dataFi]=NULL,[tipusApostapl1]=0,[valorApostapl1]=0,[quantApostapl1]=0,[tipusApostapl2]=0,[valorApostapl2]=0,[quantApostapl2]=0,[tipusApostapl3]=0,[valorApostapl3]=0,[quantApostapl3]=0,[tipusApostapl4]=0,[valorApostapl4]=0,[quantApostapl4]=0, [result1]=0, [result2]=0 WHERE [id]=" + idPartida.ToString)
+        baseDeDades.sql_insert("UPDATE partides SET [estat]='O',[dataFi]=NULL,[tipusApostapl1]=0,[valorApostapl1]=0,[quantApostapl1]=0,[tipusApostapl2]=0,[valorApostapl2]=0,[quantApostapl2]=0,[tipusApostapl3]=0,[valorApostapl3]=0,[quantApostapl3]=0,[tipusApostapl4]=0,[valorApostapl4]=0,[quantApostapl4]=0, [result1]=0, [result2]=0 WHERE [id]=" + idPartida)
     End Sub
 End Class

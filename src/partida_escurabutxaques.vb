@@ -84,7 +84,7 @@ Public Class partida_escurabutxaques
             saldo = saldo - 1
             missatge = "El jugador perd. Cap valor igual."
         End If
-        baseDeDades.sql_insert("UPDATE partides SET [estat]='A',[dataFi]='" + CStr(Now()) + "',[saldopl1]=" + saldo.ToString + " WHERE [id]=" + idPartida.ToString)
+        baseDeDades.sql_insert("UPDATE partides SET [estat]='A',[dataFi]='" + CStr(Now()) + "',[saldopl1]=" + saldo.ToString + " WHERE [id]=" + idPartida)
         Return missatge
     End Function
 End Class

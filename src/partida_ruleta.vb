@@ -90,7 +90,7 @@ Public Class partida_ruleta
         ' numeroRuleta is read only from the instance field, not from result1, so tirada_ruleta
         ' must have run on this same instance before this call.
         idPartida = idNumeric(idPartida)
-        ds = baseDeDades.sql_query("SELECT * FROM partides WHERE [id]=" + idPartida.ToString)
+        ds = baseDeDades.sql_query("SELECT * FROM partides WHERE [id]=" + idPartida)
         ' Rows(0) assumes the id exists. An unknown id, including the 0 that idNumeric gives for
         ' bad input, leaves the table empty and this line throws.
         resultRow = ds.Tables(0).Rows(0)
@@ -106,7 +106,7 @@ Public Class partida_ruleta
         ' overlap, so at most one branch can match.
         If resultRow("jugapl1").ToString = "1" Then
             '' jugador 1 ''
-            If Convert.ToInt32(resultRow("valorApostapl1").ToString) <= 36 And Convert.ToInt32(resultRow("valorApostapl1").ToString) = numeroRuleta.ToString Then
+            If Convert.ToInt32(resultRow("valorApostapl1").ToString) <= 36 And Convert.ToInt32(resultRow("valorApostapl1").ToString) = numeroRuleta Then
                 missatge = missatge + "El jugador 1 ha encertat el número de la ruleta." + vbNewLine
                 ' For a flagged player, valorAposta, saldo and quantAposta must hold integer text.
                 ' NULL or empty text makes Convert.ToInt32 throw and stops the method, and the
@@ -174,7 +174,7 @@ Public Class partida_ruleta
             End If
 
             ' es modifica el saldo del jugador 1 a la base de dades 
-            baseDeDades.sql_insert("UPDATE [partides] SET [saldopl1]=" + saldo.ToString + " WHERE [id]=" + idPartida.ToString)
+            baseDeDades.sql_insert("UPDATE [partides] SET [saldopl1]=" + saldo.ToString + " WHERE [id]=" + idPartida)
         End If
 
         ' Same bet codes, payout rule and input requirements as player 1, read from the pl2
@@ -182,7 +182,7 @@ Public Class partida_ruleta
         If resultRow("jugapl2").ToString = "1" Then
             '' jugador 2 ''
 
-            If Convert.ToInt32(resultRow("valorApostapl2").ToString) <= 36 And Convert.ToInt32(resultRow("valorApostapl2").ToString) = numeroRuleta.ToString Then
+            If Convert.ToInt32(resultRow("valorApostapl2").ToString) <= 36 And Convert.ToInt32(resultRow("valorApostapl2").ToString) = numeroRuleta Then
                 missatge = missatge + "El jugador 2 ha encertat el número de la ruleta." + vbNewLine
                 saldo = Convert.ToInt32(resultRow("saldopl2").ToString)
                 quantitatApostada = Convert.ToInt32(resultRow("quantApostapl2").ToString)
@@ -244,14 +244,14 @@ Public Class partida_ruleta
             End If
 
             ' es modifica el saldo del jugador 2 a la base de dades 
-            baseDeDades.sql_insert("UPDATE [partides] SET [saldopl2]=" + saldo.ToString + " WHERE [id]=" + idPartida.ToString)
+            baseDeDades.sql_insert("UPDATE [partides] SET [saldopl2]=" + saldo.ToString + " WHERE [id]=" + idPartida)
         End If
 
         ' Same bet codes, payout rule and input requirements as player 1, read from the pl3
         ' columns.
         If resultRow("jugapl3").ToString = "1" Then
             '' jugador 3 ''
-            If Convert.ToInt32(resultRow("valorApostapl3").ToString) <= 36 And Convert.ToInt32(resultRow("valorApostapl3").ToString) = numeroRuleta.ToString Then
+            If Convert.ToInt32(resultRow("valorApostapl3").ToString) <= 36 And Convert.ToInt32(resultRow("valorApostapl3").ToString) = numeroRuleta Then
                 missatge = missatge + "El jugador 3 ha encertat el número de la ruleta." + vbNewLine
                 saldo = Convert.ToInt32(resultRow("saldopl3").ToString)
                 quantitatApostada = Convert.ToInt32(resultRow("quantApostapl3").ToString)
@@ -313,14 +313,14 @@ Public Class partida_ruleta
             End If
 
             ' es modifica el saldo del jugador 3 a la base de dades 
-            baseDeDades.sql_insert("UPDATE [partides] SET [saldopl3]=" + saldo.ToString + " WHERE [id]=" + idPartida.ToString)
+            baseDeDades.sql_insert("UPDATE [partides] SET [saldopl3]=" + saldo.ToString + " WHERE [id]=" + idPartida)
         End If
 
         ' Same bet codes, payout rule and input requirements as player 1, read from the pl4
         ' columns.
         If resultRow("jugapl4").ToString = "1" Then
             '' jugador 4 ''
-            If Convert.ToInt32(resultRow("valorApostapl4").ToString) <= 36 And Convert.ToInt32(resultRow("valorApostapl4").ToString) = numeroRuleta.ToString Then
+            If Convert.ToInt32(resultRow("valorApostapl4").ToString) <= 36 And Convert.ToInt32(resultRow("valorApostapl4").ToString) = numeroRuleta Then
                 missatge = missatge + "El jugador 4 ha encertat el número de la ruleta." + vbNewLine
                 saldo = Convert.ToInt32(resultRow("saldopl4").ToString)
                 quantitatApostada = Convert.ToInt32(resultRow("quantApostapl4").ToString)
@@ -382,13 +382,13 @@ Public Class partida_ruleta
             End If
 
             ' es modifica el saldo del jugador 4 a la base de dades 
-            baseDeDades.sql_insert("UPDATE [partides] SET [saldopl4]=" + saldo.ToString + " WHERE [id]=" + idPartida.ToString)
+            baseDeDades.sql_insert("UPDATE [partides] SET [saldopl4]=" + saldo.ToString + " WHERE [id]=" + idPartida)
         End If
 
         ' The counter is read again from the database instead of being taken from resultRow.
         If missatge = "" Then
             '' Si cap jugador no ha realitzat l'aposta, es compta la partida sense apostes
-            ds = baseDeDades.sql_query("SELECT [partidesSenseApostes] FROM partides WHERE [id]=" + idPartida.ToString)
+            ds = baseDeDades.sql_query("SELECT [partidesSenseApostes] FROM partides WHERE [id]=" + idPartida)
             Dim partidesSenseApostesCont As Integer
             ' Empty rounds are counted per game, and any round with a bet resets the counter to 0
             ' in the updates below, so only consecutive empty rounds add up. With 3 stored, this
@@ -399,12 +399,12 @@ Public Class partida_ruleta
                 missatge = "Cap jugador ha realitzat apostes. Partida Finalitzada." + vbNewLine
                 ' Ending the game sets estat to 'T'; in this branch the incremented count is not
                 ' stored.
-                baseDeDades.sql_insert("UPDATE [partides] SET [estat] = 'T',[dataFi]='" + Now() + "' WHERE [id]=" + idPartida.ToString)
+                baseDeDades.sql_insert("UPDATE [partides] SET [estat] = 'T',[dataFi]='" + Now() + "' WHERE [id]=" + idPartida)
             Else
                 missatge = "Cap jugador ha realitzat apostes." + vbNewLine
                 ' Now() is joined in as text, so the stored date follows the current culture's
                 ' date format. The same holds for every dataFi written in this method.
-                baseDeDades.sql_insert("UPDATE partides SET [n]=1,[dataFi]='" + Now() + "',[partidesSenseApostes]=" + partidesSenseApostesCont.ToString + " WHERE [id]=" + idPartida.ToString)
+                baseDeDades.sql_insert("UPDATE partides SET [n]=1,[dataFi]='" + Now() + "',[partidesSenseApostes]=" + partidesSenseApostesCont.ToString + " WHERE [id]=" + idPartida)
             End If
 
         ElseIf multijugador = "1" Then
@@ -412,9 +412,9 @@ Public Class partida_ruleta
             ' also sets it to 'A'. Both clear dataAposta and the empty-round counter. Any
             ' multijugador value other than "1" or "0" skips both, leaving n, dataAposta and the
             ' counter unchanged.
-            baseDeDades.sql_insert("UPDATE [partides] SET [n]=1, [dataFi]='" + Now() + "',[dataAposta]=NULL, [partidesSenseApostes]=0 WHERE [id]=" + idPartida.ToString)
+            baseDeDades.sql_insert("UPDATE [partides] SET [n]=1, [dataFi]='" + Now() + "',[dataAposta]=NULL, [partidesSenseApostes]=0 WHERE [id]=" + idPartida)
         ElseIf multijugador = "0" Then
-            baseDeDades.sql_insert("UPDATE [partides] SET [n]=1,[estat]='A',[dataFi]='" + Now() + "',[dataAposta]=NULL, [partidesSenseApostes]=0 WHERE [id]=" + idPartida.ToString)
+            baseDeDades.sql_insert("UPDATE [partides] SET [n]=1,[estat]='A',[dataFi]='" + Now() + "',[dataAposta]=NULL, [partidesSenseApostes]=0 WHERE [id]=" + idPartida)
         End If
 
 
@@ -428,7 +428,7 @@ Public Class partida_ruleta
     Public Sub finalitzaRonda(ByVal idPartida As String)
         idPartida = idNumeric(idPartida)
         ' estat 'A' is the same value a single-player game gets at the end of comproba_resultats.
-        baseDeDades.sql_insert("UPDATE partides SET [estat]='A' WHERE [id]=" + idPartida.ToString)
+        baseDeDades.sql_insert("UPDATE partides SET [estat]='A' WHERE [id]=" + idPartida)
     End Sub
 
     ''' <summary>
@@ -440,7 +440,7 @@ Public Class partida_ruleta
         ' Clears all four players' bets and both results and reopens the round with estat 'O'. The
         ' saldo columns and partidesSenseApostes are not touched, so balances and the empty-round
         ' count carry over into the new round.
-        baseDeDades.sql_insert("UPDATE partides SET [estat]='O',[dataFi]=NULL,[tipusApostapl1]=0,[valorApostapl1]=0,[quantApostapl1]=0,[tipusApostapl2]=0,[valorApostapl2]=0,[quantApostapl2]=0,[tipusApostapl3]=0,[valorApostapl3]=0,[quantApostapl3]=0,[tipusApostapl4]=0,[valorApostapl4]=0,[quantApostapl4]=0, [result1]=0, [result2]=0 WHERE [id]=" + idPartida.ToString)
+        baseDeDades.sql_insert("UPDATE partides SET [estat]='O',[dataFi]=NULL,[tipusApostapl1]=0,[valorApostapl1]=0,[quantApostapl1]=0,[tipusApostapl2]=0,[valorApostapl2]=0,[quantApostapl2]=0,[tipusApostapl3]=0,[valorApostapl3]=0,[quantApostapl3]=0,[tipusApostapl4]=0,[valorApostapl4]=0,[quantApostapl4]=0, [result1]=0, [result2]=0 WHERE [id]=" + idPartida)
     End Sub
 
 End Class
