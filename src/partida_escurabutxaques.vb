@@ -1,7 +1,6 @@
 Public Class partida_escurabutxaques
     Private baseDeDades As gestor_bbdd = New gestor_bbdd
     Private ds As DataSet = New DataSet   'Inicialitza un objecte Dataset per emmagatemar el resultat de les consultes
-    Private resultRow As DataRow
     Private numeroRandom As Random = New Random()
     Private num1 As Integer
     Private num2 As Integer

@@ -9,7 +9,6 @@ Public Class partida_ruleta
     Dim baseDeDades As New gestor_bbdd
     Dim ds As New DataSet
     Dim resultRow As DataRow
-    Dim numeroRandom As New Random
     ''' <summary>
     ''' Shared by all instances; numeroAleatori draws every roulette number from this cryptographic
     ''' generator.
